@@ -105,6 +105,7 @@ Public Module Extensions
     ''' <summary>
     ''' Distance from the origin.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function Length(ByVal point As Point3D) As Double
         Return CType(point, Vector3D).Length
     End Function

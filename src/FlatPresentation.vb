@@ -34,7 +34,7 @@ Public NotInheritable Class FlatPresentation
         End Get
     End Property
 
-    Public Sub New(ByVal game As i)
+    Public Sub New(ByVal game As Game)
         MyBase.New(game)
 
         ' Shapes are positioned in canvas space, so rotating the canvas turns every table, arm and

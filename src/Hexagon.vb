@@ -91,7 +91,7 @@ Public Class Hexagon
 		Return New TableEmplacement(Me.Referential, Location, Angle + TableTennisDemo.Angle.PI / 2)
 	End Function
 
-	Sub ConnectTo(ByVal [extension] As [Hexagon], ByVal side As Integer)
+	Overloads Sub ConnectTo(ByVal [extension] As [Hexagon], ByVal side As Integer)
 		Me.ConnectTo([extension], side, side + 3)
 	End Sub
 

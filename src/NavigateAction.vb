@@ -14,6 +14,7 @@ Public MustInherit Class NavigateAction
     Public MustOverride ReadOnly Property FinalAlignment As AlignmentType
     Public MustOverride ReadOnly Property OriginLevel As OrbitLevel
     Public MustOverride ReadOnly Property FinalLevel As OrbitLevel
+    Public MustOverride ReadOnly Property Odds As Odds Implements IRandom.Odds
 
     Public Sub New(behavior As NavigateBehavior, child As Followable)
         Me.Behavior = behavior
@@ -47,7 +48,7 @@ Public MustInherit Class NavigateAction
         End Get
     End Property
 
-    Protected ReadOnly Property Game As i
+    Protected ReadOnly Property Game As Game
         Get
             Return Behavior.Game
         End Get

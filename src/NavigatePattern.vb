@@ -43,7 +43,7 @@ Public Class NavigatePattern : Inherits RandomPatternBase
       AddBalls(NextServices)
     End If
   End Sub
-  Public Sub ServeBall(ByVal referential As ShapeReferential, ByVal ball As Ball)
+  Public Overloads Sub ServeBall(ByVal referential As ShapeReferential, ByVal ball As Ball)
     Dim launch As Hit = NextService(referential, ball)
     ServeBall(launch)
   End Sub
@@ -55,7 +55,7 @@ Public Class NavigatePattern : Inherits RandomPatternBase
     AddBall(service)
     Return CType(service.Ball, PolyhedronBall)
   End Function
-  Protected Function NextService(ByVal referential As ShapeReferential) As Hit
+  Protected Overloads Function NextService(ByVal referential As ShapeReferential) As Hit
     Dim player As Player = referential.Shape.Players.Random.Occupant
     Dim target As Table = player.Tables.Random
     Dim side As PlaySide = GetSideToPopulate(referential)

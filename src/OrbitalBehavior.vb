@@ -107,7 +107,7 @@ Public MustInherit Class OrbitalBehavior
     ''' <summary>
     ''' Reads CurrentAngles from Me.Orbit, so an orbit must already be set.
     ''' </summary>
-    Public Function CreatePointOfView(level As OrbitLevel) As OrbitPointOfView
+    Public Overloads Function CreatePointOfView(level As OrbitLevel) As OrbitPointOfView
         Dim result = New OrbitPointOfView(Me.Orbit.CurrentAngles, level)
 
         Return result

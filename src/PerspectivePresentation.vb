@@ -10,7 +10,7 @@ Partial Public NotInheritable Class PerspectivePresentation
   ''' decides the visible area. Hit testing is off, so input passes through. Choices are initialized
   ''' last, after the camera, light and root visual are in place.
   ''' </summary>
-  Public Sub New(ByVal game As i)
+  Public Sub New(ByVal game As Game)
     MyBase.New(game)
     Camera.FieldOfView = 90.0
     Camera.NearPlaneDistance = 0.065

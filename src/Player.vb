@@ -1,7 +1,7 @@
 Partial Public Class Player
   Inherits Occupant
 
-  Sub New(game As i, emplacement As PlayerEmplacement,
+  Sub New(game As Game, emplacement As PlayerEmplacement,
           gravity As Dictionary(Of PlaySide, Gravity))
     MyBase.New(game, emplacement, gravity)
     ' Registers this player as the emplacement's occupant once the base is built.

@@ -33,7 +33,7 @@ Public MustInherit Class Presentation : Inherits ChoicesSelectable
             Return Dispositions.Selection
         End Get
     End Property
-    Public Sub New(game As i)
+    Public Sub New(game As Game)
         MyBase.New(game)
     End Sub
     Protected Overridable Sub AddPlayer(sender As Object, e As ItemEventArgs(Of Player))
@@ -81,7 +81,7 @@ Public MustInherit Class Presentation : Inherits ChoicesSelectable
     End Sub
     Protected MustOverride Sub UpdatePlayer(body As Body)
     Private Sub InitializeChoices(sender As Object, e As EventArgs) Handles MyBase.Initializing
-        With Dispositions.Presets()
+        With Dispositions.Presets
             .Add(New ClassicDisposition(Me, 1))
             .Add(New StarDisposition(Me, 1, 3))
             .Add(New HexagonalDisposition(Me, 2))

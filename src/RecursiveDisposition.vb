@@ -261,7 +261,7 @@ Public Class RecursiveDisposition
         Return MyBase.CreateModel(ball)
     End Function
 
-    Public Function CreateModel(referential As Referential) As RotatingModel
+    Public Overloads Function CreateModel(referential As Referential) As RotatingModel
         Dim newModel As New RotatingModel
         Dim childModel = referential.Model
         ' Reuses the inner content of the referential's current model, if any, inside a new
@@ -468,7 +468,7 @@ Public Class RecursiveDisposition
     End Function
 
     Public Overrides Function GetFolowableBalls(Of T As Ball)(side As PlaySide) As IEnumerable(Of T)
-        Return Leaf.ChildBalls.GetFolowableBalls(Of T)(side)
+        Return GetFolowableBalls(Of T)(Leaf.ChildBalls, side)
     End Function
 
     Public Function GetAllFollowables(side As PlaySide) As IEnumerable(Of Followable)

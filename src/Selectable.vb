@@ -15,7 +15,7 @@ Public MustInherit Class Selectable
         Get
             ' Lazy and always lists Settings before Actions, so it reflects the lists at the time
             ' it is enumerated.
-            Return Settings.Concat(Of ControlProvider)(Actions)
+            Return Enumerable.Concat(Of ControlProvider)(Settings, Actions)
         End Get
     End Property
 

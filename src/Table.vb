@@ -86,7 +86,7 @@ Public Class Table : Inherits Occupant
             Return side * (minDistance + Random.NextDouble * (maxDistance - minDistance))
         End Get
     End Property
-    Public Sub New(game As i, emplacement As TableEmplacement, gravity As Dictionary(Of PlaySide, Gravity), playableSides As PlaySide())
+    Public Sub New(game As Game, emplacement As TableEmplacement, gravity As Dictionary(Of PlaySide, Gravity), playableSides As PlaySide())
         MyBase.New(game, emplacement, gravity)
         Me.PlayableSides = playableSides
         ' Back-reference, so the emplacement knows its table.

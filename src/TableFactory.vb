@@ -153,8 +153,8 @@ Public Class TableFactory
             With .Children
                 .Add(Me.Board)
 
-                For Each net In Me.Nets
-                    .Add(net)
+                For Each netModel In Me.Nets
+                    .Add(netModel)
                 Next
             End With
         End With
