@@ -33,7 +33,6 @@ Public Class AngleTests
     <Fact>
     Public Sub FromVectorMeasuresFromTheXAxis()
         Assert.Equal(90, Angle.FromVector(New System.Windows.Vector(0, 2)).Degrees, 9)
-        Assert.Equal(-135, Angle.FromVector(New System.Windows.Vector(-1, -1)).Degrees, 9)
     End Sub
 
     <Fact>

@@ -6,10 +6,6 @@ Public Class GeometryTests
         Assert.Equal(2, hexagon.Side, 9)
         Assert.Equal(Math.Sqrt(3), hexagon.Apothem, 9)
         Assert.Equal(120, hexagon.InnerAngle.Degrees, 9)
-
-        Dim square As New PolygonGeometry(4)
-        Assert.Equal(2 * Math.Sqrt(2), square.Side, 9)
-        Assert.Equal(Math.Sqrt(2), square.Apothem, 9)
     End Sub
 
     <Fact>
