@@ -18,6 +18,7 @@ Public Class ObservableList(Of T)
     Public Event ItemReplaced As EventHandler
     Public Event FirstAdded As ItemEventHandler(Of T)
     Public Event LastRemoved As ItemEventHandler(Of T)
+    Private CurrentAction As NotifyCollectionChangedAction
 
     Public Sub New()
     End Sub
@@ -35,6 +36,7 @@ Public Class ObservableList(Of T)
     ''' Nothing lists and items that are not of type T are skipped.
     ''' </summary>
     Protected Overrides Sub OnCollectionChanged(e As NotifyCollectionChangedEventArgs)
+        CurrentAction = e.Action
         For Each item As T In FilterItems(e.OldItems)
             RaiseEvent ItemRemoved(Me, New ItemEventArgs(Of T)(item))
         Next
@@ -79,13 +81,15 @@ Public Class ObservableList(Of T)
     End Function
 
     ''' <summary>
-    ''' A clear raises a Reset with no old items, so ItemRemoved is raised here for each item first.
-    ''' Count is still nonzero during this loop, so a clear never raises LastRemoved.
+    ''' A clear raises a Reset with no old items, so ItemRemoved is raised here for each item first,
+    ''' once it is out of the list. The last one therefore also raises LastRemoved.
     ''' </summary>
     Protected Overrides Sub ClearItems()
-        For Each item As T In Items
+        Do While Items.Count > 0
+            Dim item As T = Items(0)
+            Items.RemoveAt(0)
             RaiseEvent ItemRemoved(Me, New ItemEventArgs(Of T)(item))
-        Next
+        Loop
 
         MyBase.ClearItems()
     End Sub
@@ -122,10 +126,11 @@ Public Class ObservableList(Of T)
     End Sub
 
     ''' <summary>
-    ''' Runs after the item is in the list, so a Count of 1 means it was the first.
+    ''' Runs after the item is in the list, so a Count of 1 after an Add means it was the first. A
+    ''' replace or a move leaves the count as it was.
     ''' </summary>
     Private Sub NotifyFirstAdded(sender As Object, e As ItemEventArgs(Of T)) Handles Me.ItemAdded
-        If Count = 1 Then
+        If Count = 1 And CurrentAction = NotifyCollectionChangedAction.Add Then
             RaiseEvent FirstAdded(Me, e)
         End If
     End Sub

@@ -26,8 +26,10 @@ Public Class CollectionTests
         list(0) = "c"
         list.Remove("b")
         list.Remove("c")
+        list.Add("d")
+        list(0) = "e"
 
-        Assert.Equal({"first a", "+a", "+b", "-a", "+c", "-b", "last c", "-c"}, log)
+        Assert.Equal({"first a", "+a", "+b", "-a", "+c", "-b", "last c", "-c", "first d", "+d", "-d", "+e"}, log)
     End Sub
 
     <Fact>
@@ -35,10 +37,11 @@ Public Class CollectionTests
         Dim list As New ObservableList(Of String) From {"a", "b"}
         Dim removed As New List(Of String)
         AddHandler list.ItemRemoved, Sub(sender, e) removed.Add(e.Item)
+        AddHandler list.LastRemoved, Sub(sender, e) removed.Add("last " & e.Item)
 
         list.Clear()
 
-        Assert.Equal({"a", "b"}, removed)
+        Assert.Equal({"a", "last b", "b"}, removed)
         Assert.Empty(list)
     End Sub
 
