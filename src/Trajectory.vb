@@ -51,6 +51,8 @@ Public Class Trajectory
         ' With Stop, the animated offsets go back to their base values once the storyboard ends or
         ' is removed, instead of holding the last frame.
         Me.Storyboard.FillBehavior = FillBehavior.Stop
+        ' Must be set before CreateAnimation, which gives each animation the storyboard's Duration.
+        Me.Storyboard.Duration = duration
 
         Me.XAnimation = CreateAnimation(
             Gravity.Vector.X, impulsion.X,
@@ -66,8 +68,6 @@ Public Class Trajectory
             Gravity.Vector.Z, impulsion.Z,
             TranslateTransform3D.OffsetZProperty
         )
-
-        Me.Storyboard.Duration = duration
 
     End Sub
 
@@ -301,7 +301,7 @@ Public Class Trajectory
         'As such, speed has a minimum, which is the result of these conditions
 
         Dim hmin = Math.Max(minHeightAtNet,
-                            ((a * minHit * d * (d - v)) ^ 2 - a0 * (d - v) + d * h) / v)
+                            (a * minHit ^ 2 * d * (d - v) / v - a0 * (d - v) + d * h) / v)
         ' Duration for which the parabola from height a0 to h passes at exactly hmin after the
         ' fraction d/v of the horizontal path. For example, a0 = 1, h = 0, d = 1, v = 2, hmin = 1
         ' and a = -5 give time² = 0.4, about 0.63 s.
@@ -383,7 +383,7 @@ Public Class Trajectory
 
         'Deduce height at net
         Dim blockTime = t * ratioAtNet
-        Dim originAboveBlock As Double = a * blockTime ^ 2 + verticalSpeed * blockTime + origin.Z
+        Dim originAboveBlock As Double = a * blockTime ^ 2 + ball.Side * verticalSpeed * blockTime + a0
 
         Return New Trajectory(speedRatio, attacker,
                               table, ball,
