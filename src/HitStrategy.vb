@@ -29,12 +29,10 @@ Public Class HitStrategy
         Dim bounceTarget As Point3D = Me.ChooseTarget(ball, table, defenderPlayer.GetSide(table), ball.Side)
 
         ' Bounce duration is the mean of the front and back interception times, e.g. 0.2 s and 0.4
-        ' s give 0.3 s. Both must exist; if either is Nothing, .Value throws
-        ' InvalidOperationException.
-        Dim bounceDuration As TimeSpan = Extensions.Multiply(
-            If(frontCatch.HasValue And backCatch.HasValue,
-               New TimeSpan?(frontCatch.Value + backCatch.Value),
-               New TimeSpan?()).Value, 0.5R)
+        ' s give 0.3 s. When the ball's line misses the defender's reach there are none, and no
+        ' bounce and hit are planned.
+        If Not (frontCatch.HasValue And backCatch.HasValue) Then Return Nothing
+        Dim bounceDuration As TimeSpan = Extensions.Multiply(frontCatch.Value + backCatch.Value, 0.5R)
 
         Dim bounceAndHit As BounceAndHit = f.CreateBounceAndHit(speedRatio, previous, table, bounceDuration, bounceTarget)
         Return bounceAndHit
@@ -102,7 +100,7 @@ Public Class HitStrategy
         Dim ballTargetAtDefenderRef As Point = CType(previous.Project(CType(previous.Effect.Target.Location, Vector3D)) - defenderOrigin, Point)
 
         Dim p0 = ballTargetAtDefenderRef
-        Dim p1 = ballTargetAtDefenderRef + ballTarget
+        Dim p1 = ballTargetAtDefenderRef + previous.Project(previous.Reflexion)
 
         Dim x0 = p0.X
         Dim y0 = p0.Y

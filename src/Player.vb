@@ -99,8 +99,9 @@ Partial Public Class Player
     If e.Hit.Effect.Defender IsNot Me Then Return
     Dim Ball = e.Hit.Ball
     If ShouldIntercept(e.Hit) Then
-      Dim A = CreateBounceAndHit(e.Hit), B = A.Bounce
-      If CheckWithinReach(B) Then
+      ' The strategy plans nothing when the ball's line misses the defender's reach.
+      Dim A = CreateBounceAndHit(e.Hit), B = A?.Bounce
+      If B IsNot Nothing AndAlso CheckWithinReach(B) Then
         PendingHits.Add(Ball, A)
         AddHandler Ball.Destroyed, AddressOf RemovePendingHit
         ' NextHit is the minimum over pending hits, so the arm moves only when the new hit comes
