@@ -111,9 +111,9 @@ Public Class Body : Inherits Animatable
                 connector = connector.Extension
             End While
 
-            ' The resulting posture is placed at the tip of the last connector, with the
-            ' accumulated angle.
-            Dim currentPosture = New Posture(Me, currentOffset, currentAngle, currentOffset, Arm.Height)
+            ' The resulting posture is placed at the tip of the last connector, shifted by the
+            ' body's own offset, with the accumulated angle.
+            Dim currentPosture = New Posture(Me, Offset + currentOffset, currentAngle, Offset, Arm.Height)
             Return New Squeleton(currentPosture, points)
         End Get
     End Property
@@ -135,8 +135,9 @@ Public Class Body : Inherits Animatable
     ''' Translates this <see cref="Body"/> to the specified <paramref name="targetOffset"/> and playing the specified amount of <paramref name="duration"/>
     ''' </summary>
     Public Sub Translate(targetOffset As Vector, duration As TimeSpan)
-        ' A zero or negative duration sets the offset at once, with no animation.
-        If duration <= Nothing Then Me.Offset = targetOffset : Return
+        ' A zero or negative duration sets the offset at once and removes any animation, which
+        ' would otherwise keep holding its end value over it.
+        If duration <= Nothing Then Me.Offset = targetOffset : BeginAnimation(OffsetProperty, Nothing) : Return
         Dim a = New VectorAnimation(targetOffset, duration)
         BeginAnimation(OffsetProperty, a)
     End Sub

@@ -35,11 +35,13 @@ Public Class Connector
     End Property
 
     ''' <summary>
-    ''' A zero or negative duration sets the angle at once, with no animation.
+    ''' A zero or negative duration sets the angle at once and removes any animation, which would
+    ''' otherwise keep holding its end value over it.
     ''' </summary>
     Public Sub Rotate(ByVal targetAngle As Angle, ByVal duration As TimeSpan)
         If duration <= TimeSpan.Zero Then
             Me.Angle = targetAngle
+            BeginAnimation(AngleProperty, Nothing)
         Else
             Dim animation As New AngleAnimation(targetAngle, duration)
             BeginAnimation(AngleProperty, animation)
@@ -68,7 +70,8 @@ Public Class Connector
     End Sub
 
     Protected Overrides Function CreateInstanceCore() As Freezable
-        Return New Connector(Support, Lenght)
+        ' The clone keeps its support but is not made the support's extension.
+        Return New Connector(Lenght) With {.Support = Support}
     End Function
 
     ''' <summary>
