@@ -37,7 +37,7 @@ Public Class CheckBoxSetting
 
     Protected Overrides Function CreateSelector() As Control
 
-        Dim checkBox As New CheckBox With {.IsChecked = Me.DefaultValue}
+        Dim checkBox As New CheckBox With {.IsChecked = Me.Value}
 
         AddHandler checkBox.Click, AddressOf GetCheckBoxValue
         ' Both handlers come off on Unloaded, so unloaded boxes leave CheckBoxes.

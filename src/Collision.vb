@@ -138,7 +138,7 @@ Public MustInherit Class Collision
 
     Protected Function GetPosition(origin As Point3D, impulsion As Vector3D, duration As TimeSpan) As Vector
 
-        Return Me.Project(impulsion).Length * duration.TotalSeconds * Me.Project(CType(origin + impulsion, Vector3D))
+        Return Me.Project(CType(origin, Vector3D)) + duration.TotalSeconds * Me.Project(impulsion)
 
     End Function
 

@@ -89,7 +89,7 @@ Public Class StarDisposition : Inherits Disposition
     End Sub
     Public Overrides Function CreateStrategies(pattern As RandomPatternBase) As Strategy()
         ' Star layouts offer only "Anyone" and "Except source"; there is no source-only strategy.
-        Return {New Strategy(pattern, True, True), New Strategy(pattern, True, False)}
+        Return {New Strategy(pattern, True, True), New Strategy(pattern, False, True)}
     End Function
     Private Sub InitializeChoices(sender As Object, e As EventArgs) Handles MyBase.Initializing
         Patterns.Presets.Add(New SpiralPattern(Me, 0, 1))
