@@ -127,7 +127,7 @@ Public MustInherit Class AlignedOrbit
     ''' </summary>
     Private Sub EndZoom(sender As Object, e As EventArgs)
         Dim clock = DirectCast(sender, AnimationClock)
-        AddHandler clock.Completed, AddressOf EndZoom
+        RemoveHandler clock.Completed, AddressOf EndZoom
         RaiseEvent ZoomCompleted(Me, EventArgs.Empty)
     End Sub
 

@@ -197,7 +197,7 @@ Public Class ShapeReferential
     Public Overrides Function ToString() As String
         Dim result As New Text.StringBuilder(MyBase.ToString())
         result.Append(" Level: " & Level)
-        result.Append(" Type: " & Model.GetType().Name)
+        result.Append(" Type: " & Model?.GetType().Name)
         Dim rotation As AxisAngleRotation3D = Me.Transform.AxisRotation.Rotation
         result.Append(" Rotation (Original): " & rotation.Angle)
         Dim gt3d As GeneralTransform3D
@@ -209,8 +209,10 @@ Public Class ShapeReferential
         End If
 
         Dim p3dt3d As Point3D
-        p3dt3d = Model.Outer.Transform.Transform(p3dt3d)
-        result.Append(" Translation (Outer): " & p3dt3d.ToString())
+        If Model IsNot Nothing Then
+            p3dt3d = Model.Outer.Transform.Transform(p3dt3d)
+            result.Append(" Translation (Outer): " & p3dt3d.ToString())
+        End If
         p3dt3d = New Point3D
         p3dt3d = Me.Transform.Translation.Transform(p3dt3d)
         result.Append(" Translation (Original): " & p3dt3d.ToString())

@@ -23,7 +23,7 @@ Public MustInherit Class ZoomAction
     End Property
 
     Public Function GetDistance(ByVal level As OrbitLevel) As Double
-        Return Behavior.Distance
+        Return level.Distance
     End Function
 
     Public Sub New(ByVal behavior As NavigateBehavior, ByVal child As Followable)
