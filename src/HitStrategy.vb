@@ -90,8 +90,6 @@ Public Class HitStrategy
        previous As Hit, point As InterceptionPoint
     ) As TimeSpan?
 
-        Dim ballTarget = previous.Project(CType(previous.Effect.Target.Location, Vector3D))
-
         Dim defender = previous.Effect.Defender
         Dim speed = previous.Effect.Speed
         Dim defenderOrigin = previous.Project(CType(defender.Emplacement.Location, Vector3D))
