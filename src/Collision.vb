@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Media.Media3D
-Imports DoubleComplex
 
 ''' <summary>
 ''' A point where a ball's trajectory starts. Each collision becomes the Origin of its outgoing

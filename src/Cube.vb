@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Math
-Imports DoubleComplex
 Imports System.Windows.Media.Media3D
 
 ''' <summary>

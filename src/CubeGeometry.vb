@@ -1,5 +1,4 @@
 Imports System.Math
-Imports DoubleComplex
 
 ''' <summary>
 ''' Cube geometry: four-sided faces are passed to the base.

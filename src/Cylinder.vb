@@ -1,5 +1,4 @@
 Imports System.Math
-Imports DoubleComplex
 Imports System.Windows.Media.Media3D
 
 Public Class Cylinder

@@ -1,6 +1,5 @@
 Imports System.Math
 Imports System.Windows
-Imports DoubleComplex
 Imports System.Windows.Media.Media3D
 
 ''' <summary>

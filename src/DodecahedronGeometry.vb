@@ -1,4 +1,3 @@
-Imports DoubleComplex
 Imports System.Math
 
 ''' <summary>
