@@ -19,13 +19,13 @@ Public MustInherit Class Emplacement
 		End Get
 	End Property
 
-	Private _Parent As Referential
+	Private _Referential As Referential
 	Public Property Referential As Referential
 		Get
-			Return Me._Parent
+			Return Me._Referential
 		End Get
 		Set(ByVal value As Referential)
-			Me._Parent = value
+			Me._Referential = value
 		End Set
 	End Property
 

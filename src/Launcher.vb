@@ -25,9 +25,9 @@ Public Class Launcher
     Private Shared Function StartsWith(args() As String,
                                        ParamArray parameters() As String) As Boolean
 
-        For Each startWithed In parameters
+        For Each prefix In parameters
 
-            If args.Any(Function(arg) arg.StartsWith(startWithed)) Then
+            If args.Any(Function(arg) arg.StartsWith(prefix)) Then
                 Return True
             End If
 

@@ -67,11 +67,10 @@ Public Class NavigatePattern : Inherits RandomPatternBase
   Protected Overrides Function NextBall(ByVal parent As Referential, ByVal side As PlaySide) As Ball
     Dim children As IEnumerable(Of Ball) = CType(parent, ShapeReferential).Shape.GetChildBalls(side)
     Dim referentialsOnSide As Integer = children.OfType(Of PolyhedronBall).Count
-    ' navigateBallsOnSide counts the remaining free slots on the side.
-    Dim navigateBallsOnSide As Integer = (MaxBallsPerSide - children.Count)
+    Dim freeSlotsOnSide As Integer = (MaxBallsPerSide - children.Count)
     ' A referential ball is forced only when exactly two slots remain. Example: two ordinary balls
     ' already on the side, so 0 < 2 and 4 - 2 = 2.
-    If referentialsOnSide < MinReferentialsPerSide And navigateBallsOnSide = MinReferentialsPerSide Then
+    If referentialsOnSide < MinReferentialsPerSide And freeSlotsOnSide = MinReferentialsPerSide Then
       Return Disposition.CreateReferentialBall(parent, side)
     Else
       Return MyBase.NextBall(parent, side)

@@ -65,13 +65,13 @@ Public Class ObservableList(Of T)
     ''' the first item goes in at index 0. Like Sort, this raises no events.
     ''' </summary>
     Public Sub Shuffle()
-        Dim key = New List(Of T)(Items)
+        Dim remaining = New List(Of T)(Items)
         Items.Clear()
 
-        Do Until key.Count = 0
-            Dim index = Random.Next(key.Count)
-            Items.Insert(Random.Next(Items.Count), key(index))
-            key.RemoveAt(index)
+        Do Until remaining.Count = 0
+            Dim index = Random.Next(remaining.Count)
+            Items.Insert(Random.Next(Items.Count), remaining(index))
+            remaining.RemoveAt(index)
         Loop
     End Sub
 

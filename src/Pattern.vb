@@ -69,10 +69,10 @@ Public MustInherit Class Pattern
 
   Protected Function GetOrigin(ball As Ball, server As Player,
                                table As Table) As Point3D
-    ' The margin is 30% of the ball side, for example side 0.04 gives about 0.012. 0.3! is a
-    ' Single literal, so the factor is slightly above 0.3.
-    Dim Margin As Double = ball.Side * 0.3!
-    Return table.RandomOriginLocation(ball, server.GetSide(table), Margin)
+    ' The service starts 0.3 off the table on the ball's play side, whose value gives the sign.
+    ' 0.3! is a Single literal, so the height is slightly above 0.3.
+    Dim Height As Double = ball.Side * 0.3!
+    Return table.RandomOriginLocation(ball, server.GetSide(table), Height)
   End Function
 
   Public Overrides Property IsSelected As Boolean

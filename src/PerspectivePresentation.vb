@@ -50,11 +50,11 @@ Partial Public NotInheritable Class PerspectivePresentation
 
   Protected Overrides Sub UpdatePlayer(body As Body)
     Dim Player = body.Player
-    Dim Stuffy = body.Squeleton.Posture
+    Dim Posture = body.Squeleton.Posture
     Dim Emplacement = Player.Emplacement
     ' WPF matrices act on row vectors, so the posture is applied first (racket-local) and then the
     ' emplacement. Swapping the operands would place rackets wrongly.
-    Dim Matrix = Matrix3D.Multiply(Stuffy.Matrix, Emplacement.Matrix)
+    Dim Matrix = Matrix3D.Multiply(Posture.Matrix, Emplacement.Matrix)
     Rackets(Player).Transform = New MatrixTransform3D(Matrix)
   End Sub
 
@@ -173,9 +173,9 @@ Partial Public NotInheritable Class PerspectivePresentation
       ' Base default is used when there is no disposition, or when its preferred behavior is not
       ' currently a preset.
       If Disposition Is Nothing Then Return MyBase.GetDefault(choice)
-      Dim B = Disposition.DefaulBehavior
-      If Not choice.Presets.Contains(B) Then Return MyBase.GetDefault(choice)
-      Return B
+      Dim PreferredBehavior = Disposition.DefaulBehavior
+      If Not choice.Presets.Contains(PreferredBehavior) Then Return MyBase.GetDefault(choice)
+      Return PreferredBehavior
     ElseIf choice Is Dispositions Then
       Return RecursiveDisposition
     End If

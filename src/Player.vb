@@ -100,13 +100,13 @@ Partial Public Class Player
     Dim Ball = e.Hit.Ball
     If ShouldIntercept(e.Hit) Then
       ' The strategy plans nothing when the ball's line misses the defender's reach.
-      Dim A = CreateBounceAndHit(e.Hit), B = A?.Bounce
-      If B IsNot Nothing AndAlso CheckWithinReach(B) Then
-        PendingHits.Add(Ball, A)
+      Dim BounceAndHit = CreateBounceAndHit(e.Hit), Bounce = BounceAndHit?.Bounce
+      If Bounce IsNot Nothing AndAlso CheckWithinReach(Bounce) Then
+        PendingHits.Add(Ball, BounceAndHit)
         AddHandler Ball.Destroyed, AddressOf RemovePendingHit
         ' NextHit is the minimum over pending hits, so the arm moves only when the new hit comes
         ' before all others.
-        If A Is NextHit Then PositionArm(A.Hit)
+        If BounceAndHit Is NextHit Then PositionArm(BounceAndHit.Hit)
       End If
     End If
     AddHandler Ball.Bouncing, AddressOf SetInterception
@@ -143,9 +143,9 @@ Partial Public Class Player
       e.Bounce = PendingHits(Ball).Bounce
       AddHandler Ball.ReachedPlayer, AddressOf StrikeBack
     Else
-      Dim Impulsion =
+      Dim BounceTrajectory =
                 Trajectory.FromImpulsion(Game.Disposition.SpeedRatio, Me, e.Previous.Table, Ball, e.Previous.Effect.Target.Location, e.Previous.Reflexion, TimeSpan.FromSeconds(1.0!))
-      e.Bounce = New Bounce(Impulsion, e.Previous)
+      e.Bounce = New Bounce(BounceTrajectory, e.Previous)
     End If
 
   End Sub

@@ -522,8 +522,8 @@ Public Class RecursiveDisposition
     Private Sub InitializeTransforms(referential As ShapeReferential)
         ' Children are initialized before their parent, walking every polyhedron ball from
         ' RootParent down.
-        For Each ballReferential In referential.ChildBalls.OfType(Of PolyhedronBall)()
-            InitializeTransforms(ballReferential.Referential)
+        For Each childBall In referential.ChildBalls.OfType(Of PolyhedronBall)()
+            InitializeTransforms(childBall.Referential)
         Next
         referential.InitializeTransforms()
     End Sub

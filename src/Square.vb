@@ -35,8 +35,8 @@ Public Class Square
     Public Sub ConnectToFallowing()
         Dim pentagon = DirectCast(Neighbours(4), Pentagon)
         Tables(4) = pentagon.Tables(1)
-        For playerType = 0 To 1
-            Players(4 + playerType) = pentagon.Players(2 - playerType)
+        For offset = 0 To 1
+            Players(4 + offset) = pentagon.Players(2 - offset)
         Next
     End Sub
 End Class
