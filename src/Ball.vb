@@ -236,7 +236,7 @@ Public Class AngleAnimation : Inherits AnimationTimeline
     Dim origin As Angle = CType(defaultOriginValue, Angle)
     ' Plain linear interpolation of raw radians, not the shortest way round. Example: from 10° to
     ' 50° at progress 0.25 gives 20°. CurrentProgress must have a value when this is called.
-    Return origin + ([To] - CType(defaultOriginValue, Angle)) * animationClock.CurrentProgress.Value
+    Return origin + ([To] - origin) * animationClock.CurrentProgress.Value
   End Function
 End Class
 Public MustInherit Class Ball : Inherits Followable

@@ -2,7 +2,7 @@ Public Class ChildAlignedOrbit : Inherits AlignedOrbit
 
     Public Sub New(origin As OrbitPointOfView, isInstant As Boolean)
         ' Follows the child of the point of view's level.
-        Me.New(origin.Level.Child, CType(origin, PointOfView), isInstant)
+        Me.New(origin.Level.Child, origin, isInstant)
     End Sub
 
     Public Sub New(child As Followable, origin As PointOfView, isInstant As Boolean)

@@ -194,7 +194,7 @@ Public Module Extensions
     <System.Runtime.CompilerServices.Extension()> _
     Public Sub Add(ByVal parent As Model3DGroup, ByVal child As Model)
         ' The Model is added through its Outer Model3D.
-        Add(parent, CType(child.Outer, Model3D))
+        Add(parent, child.Outer)
     End Sub
 
     <System.Runtime.CompilerServices.Extension()> _
@@ -208,12 +208,12 @@ Public Module Extensions
 
     <System.Runtime.CompilerServices.Extension()> _
     Public Sub Remove(ByVal parent As Model3DGroup, ByVal child As Model)
-        Remove(parent, CType(child.Outer, Model3D))
+        Remove(parent, child.Outer)
     End Sub
 
     <System.Runtime.CompilerServices.Extension()> _
     Public Function Contains(ByVal parent As Model3DGroup, ByVal child As Model) As Boolean
-        Return parent.Children.Contains(CType(child.Outer, Model3D))
+        Return parent.Children.Contains(child.Outer)
     End Function
 
 #End Region

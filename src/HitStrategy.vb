@@ -18,12 +18,8 @@ Public Class HitStrategy
         table As Table
     ) As BounceAndHit
 
-        Dim f As HitStrategy = Me
-        Dim topOfBounce = Trajectory.GetMaximum(previous.Gravity,
-                                                previous.Reflexion)
-
-        Dim frontCatch = f.GetLimitInterception(previous, InterceptionPoint.Front)
-        Dim backCatch = f.GetLimitInterception(previous, InterceptionPoint.Back)
+        Dim frontCatch = Me.GetLimitInterception(previous, InterceptionPoint.Front)
+        Dim backCatch = Me.GetLimitInterception(previous, InterceptionPoint.Back)
         Dim ball = previous.Ball
         Dim defenderPlayer As Player = table(previous.Effect.Defender)
         Dim bounceTarget As Point3D = Me.ChooseTarget(ball, table, defenderPlayer.GetSide(table), ball.Side)
@@ -34,8 +30,7 @@ Public Class HitStrategy
         If Not (frontCatch.HasValue And backCatch.HasValue) Then Return Nothing
         Dim bounceDuration As TimeSpan = Extensions.Multiply(frontCatch.Value + backCatch.Value, 0.5R)
 
-        Dim bounceAndHit As BounceAndHit = f.CreateBounceAndHit(speedRatio, previous, table, bounceDuration, bounceTarget)
-        Return bounceAndHit
+        Return Me.CreateBounceAndHit(speedRatio, previous, table, bounceDuration, bounceTarget)
 
     End Function
 
@@ -65,7 +60,6 @@ Public Class HitStrategy
         Dim bounce As New Bounce(bounceTrajectory, previous)
 
         Dim bounceTarget = bounce.Effect.Target.Location
-        Dim farHitTarget = hitTarget - bounceTarget
 
         Dim hitTrajectory = Trajectory.FromMinHeightAtNet(speedRatio,
                                                           previous.Effect.Defender,

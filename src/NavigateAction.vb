@@ -62,17 +62,13 @@ Public MustInherit Class NavigateAction
 
     Protected ReadOnly Property Disposition As RecursiveDisposition
         Get
-            Dim result = Behavior.Disposition
-
-            Return result
+            Return Behavior.Disposition
         End Get
     End Property
 
     Protected ReadOnly Property Pattern As NavigatePattern
         Get
-            Dim result = Me.Disposition.Pattern
-
-            Return result
+            Return Me.Disposition.Pattern
         End Get
     End Property
 

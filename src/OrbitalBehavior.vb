@@ -43,25 +43,19 @@ Public MustInherit Class OrbitalBehavior
 
     Public ReadOnly Property Child As Followable
         Get
-            Dim result = Me.AlignedOrbit.Child
-
-            Return result
+            Return Me.AlignedOrbit.Child
         End Get
     End Property
 
     Public ReadOnly Property RootParent As ShapeReferential
         Get
-            Dim result = Me.Disposition.RootParent
-
-            Return result
+            Return Me.Disposition.RootParent
         End Get
     End Property
 
     Public ReadOnly Property Disposition As OrbitalDisposition
         Get
-            Dim result = CType(Me.Presentation.Disposition, OrbitalDisposition)
-
-            Return result
+            Return CType(Me.Presentation.Disposition, OrbitalDisposition)
         End Get
     End Property
 
@@ -108,8 +102,6 @@ Public MustInherit Class OrbitalBehavior
     ''' Reads CurrentAngles from Me.Orbit, so an orbit must already be set.
     ''' </summary>
     Public Overloads Function CreatePointOfView(level As OrbitLevel) As OrbitPointOfView
-        Dim result = New OrbitPointOfView(Me.Orbit.CurrentAngles, level)
-
-        Return result
+        Return New OrbitPointOfView(Me.Orbit.CurrentAngles, level)
     End Function
 End Class

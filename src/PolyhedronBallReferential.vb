@@ -68,7 +68,7 @@ Public Class PolyhedronBallReferential : Inherits BallReferential
     ''' <inheritdoc/>
     Protected Overrides Function GetRootContainerModel() As Model
         ' The root model is the presentation's model for this ball.
-        Return PerspectivePresentation.Balls(CType(Ball, Ball))
+        Return PerspectivePresentation.Balls(Ball)
     End Function
 
 End Class

@@ -95,8 +95,7 @@ Public Class Table : Inherits Occupant
     Public Function GetReflexion(vector As Vector3D, side As PlaySide) As Vector3D
         ' Mirror across the surface: r = v − 2(v·n)n, with n taken as unit length. For example,
         ' (1,0,−1) with n = (0,0,1) gives (1,0,1).
-        Dim r3d = vector - (2 * Vector3D.DotProduct(vector, Gravity(side).UpDirection) * Gravity(side).UpDirection)
-        Return r3d
+        Return vector - (2 * Vector3D.DotProduct(vector, Gravity(side).UpDirection) * Gravity(side).UpDirection)
     End Function
     Public Function GetReflexion(hit As Hit) As Vector3D
         Return GetReflexion(hit.Effect.FinalSpeed, hit.Side)
