@@ -10,7 +10,7 @@ Public Class BallFactory
     Inherits ModelFactory
 
     Public ReadOnly Brush As SolidColorBrush
-    Public ReadOnly Radius As Double = 0.05
+    Public ReadOnly Radius As Double = Ball.Radius
     ''' <summary>
     ''' Passed to Integer parameters; 8 converts exactly.
     ''' </summary>

@@ -182,7 +182,7 @@ Public MustInherit Class CameraBehavior
     Public Translation As New TranslateTransform3D
     Protected FollowYawRotation As New AxisAngleRotation3D(New Vector3D(0, 0, 1), DefaultYaw)
     Protected FollowPitchRotation As New AxisAngleRotation3D(New Vector3D(0, 1, 0), DefaultPicth)
-    Protected FollowRollRotation As New AxisAngleRotation3D(New Vector3D(1, 0, 0), 0)
+    Protected FollowRollRotation As New AxisAngleRotation3D(New Vector3D(1, 0, 0), DefaultRoll)
     Public ReadOnly Property CombinedTransforms As Transform3DGroup
         Get
 

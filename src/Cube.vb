@@ -103,7 +103,7 @@ Public Class Cube
 
     Public Overrides ReadOnly Property Zoom As Double?
         Get
-            Return 3.0R
+            Return DefaultZoom
         End Get
     End Property
 

@@ -56,7 +56,7 @@ Public Class Dodecahedron
 
     Public Overrides ReadOnly Property Zoom As Double?
         Get
-            Return 5.0R
+            Return DefaultZoom
         End Get
     End Property
 
@@ -79,8 +79,8 @@ Public Class Dodecahedron
 
     Public Shared ReadOnly Property DefaultSide As Double
         Get
-            ' Five times the geometry default, in line with DefaultZoom 5.
-            Return 5.0R * DodecahedronGeometry.DefaultSide
+            ' DefaultZoom times the geometry default.
+            Return DefaultZoom * DodecahedronGeometry.DefaultSide
         End Get
     End Property
 

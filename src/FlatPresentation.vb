@@ -50,7 +50,7 @@ Public NotInheritable Class FlatPresentation
         Dim ball = e.Item
         Dim ellipse As New Ellipse
         ellipse.Fill = New SolidColorBrush(Colors.Green)
-        Dim size As Double = 0.1
+        Dim size As Double = ball.Diameter
         ellipse.Width = size
         ellipse.Height = size
 

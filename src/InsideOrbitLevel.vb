@@ -20,7 +20,7 @@ Public Class InsideOrbitLevel : Inherits UnderOrbitLevel
         Get
             ' Sits just inside the child. FarDistance 40 and a child at 3 give 1 − 3 = −2, so
             ' the result is negative when the child is farther than 2.5 % of FarDistance.
-            Return FarDistance * 0.025 - ChildCenterDistance
+            Return FarDistance * PolyhedronBall.Ratio - ChildCenterDistance
         End Get
     End Property
 

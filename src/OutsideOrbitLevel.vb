@@ -18,7 +18,7 @@ Public Class OutsideOrbitLevel : Inherits AboveOrbitLevel
         Get
             ' Sits just outside the child. For example, FarDistance 40 and a child at distance
             ' 3 give 1 + 3 = 4.
-            Return FarDistance * 0.025 + ChildCenterDistance
+            Return FarDistance * PolyhedronBall.Ratio + ChildCenterDistance
         End Get
     End Property
 

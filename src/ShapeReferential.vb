@@ -112,7 +112,7 @@ Public Class ShapeReferential
     Public Overrides ReadOnly Property Scale As Double
         Get
             If CanBeScaled Then
-                Return 0.025
+                Return PolyhedronBall.Ratio
             Else
                 Return MyBase.Scale
             End If
