@@ -22,7 +22,7 @@ Public Class Arm
     ''' </summary>
     Public ReadOnly Property Size As Double()
         Get
-            Return New Double() {UpperArm.Lenght, ForeArm.Lenght, Hand.Lenght}
+            Return New Double() {UpperArm.Length, ForeArm.Length, Hand.Length}
         End Get
 
     End Property
@@ -44,7 +44,7 @@ Public Class Arm
     ''' </summary>
     Public ReadOnly Property FarReach As Double
         Get
-            Return (UpperArm.Lenght + ForeArm.Lenght) * FarReachFraction
+            Return (UpperArm.Length + ForeArm.Length) * FarReachFraction
         End Get
     End Property
 
@@ -53,7 +53,7 @@ Public Class Arm
     ''' </summary>
     Public ReadOnly Property MaxReach As Double
         Get
-            Return (UpperArm.Lenght + ForeArm.Lenght) * MaxReachFraction
+            Return (UpperArm.Length + ForeArm.Length) * MaxReachFraction
         End Get
     End Property
 

@@ -31,15 +31,15 @@ Public Structure Angle
     ' points down. Example: (1, 0, -1) gives 45°.
     Return FromVector(New Vector(vector.To2D.Length, -vector.Z))
   End Function
-  Public Shared Function GetRoll(ByVal vactor1 As Vector3D, ByVal vector2 As Vector3D, _
+  Public Shared Function GetRoll(ByVal vector1 As Vector3D, ByVal vector2 As Vector3D, _
       ByVal normal As Vector3D) As Angle
     ' Both vectors are flattened onto the plane perpendicular to normal before measuring, so any
     ' component along normal does not affect the roll.
-    Dim rollAngle As Angle = Between(GetProjectionOnPlane(vactor1, normal), GetProjectionOnPlane(vector2, normal))
+    Dim rollAngle As Angle = Between(GetProjectionOnPlane(vector1, normal), GetProjectionOnPlane(vector2, normal))
     Dim sign As Integer = 1
     ' The unsigned angle gets its sign from the triple product: negative when the cross product of
     ' the vectors points against normal.
-    If Vector3D.DotProduct(Vector3D.CrossProduct(vactor1, vector2), normal) < 0 Then sign *= -1
+    If Vector3D.DotProduct(Vector3D.CrossProduct(vector1, vector2), normal) < 0 Then sign *= -1
     Return sign * rollAngle
   End Function
   Public Shared Function GetSign(ByVal projected As Vector3D, ByVal reference As Vector3D, _
@@ -104,11 +104,11 @@ Public Structure Angle
     ' WPF's Quaternion constructor takes the angle in degrees, not radians.
     Return New Quaternion(axis, Degrees)
   End Function
-  Public Function ToVector(ByVal lenght As Double) As Vector
+  Public Function ToVector(ByVal length As Double) As Vector
     Dim vector As Vector
     ' Polar to Cartesian. Example: 90° with length 2 gives roughly (0, 2).
-    vector.X = lenght * Cos()
-    vector.Y = lenght * Sin()
+    vector.X = length * Cos()
+    vector.Y = length * Sin()
     Return vector
   End Function
   Public Shared Operator +(ByVal left As Angle, ByVal right As Angle) As Angle

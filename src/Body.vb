@@ -106,7 +106,7 @@ Public Class Body : Inherits Animatable
 
             While connector IsNot Nothing
                 currentAngle += connector.Angle
-                currentOffset += currentAngle.ToVector(connector.Lenght)
+                currentOffset += currentAngle.ToVector(connector.Length)
                 AddPoint(points, currentOffset)
                 connector = connector.Extension
             End While

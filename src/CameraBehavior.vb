@@ -98,7 +98,7 @@ Public MustInherit Class CameraBehavior
     Public Shared ReadOnly UpDirection As New Vector3D(0, 0, 1)
 
     Public Const DefaultYaw As Double = -90.0
-    Public Const DefaultPicth As Double = -45
+    Public Const DefaultPitch As Double = -45
     Public Const DefaultRoll As Double = 0
 
     Protected WithEvents PitchSetting As SliderSetting
@@ -181,7 +181,7 @@ Public MustInherit Class CameraBehavior
     Public ReadOnly FollowRotation As New Transform3DGroup
     Public Translation As New TranslateTransform3D
     Protected FollowYawRotation As New AxisAngleRotation3D(New Vector3D(0, 0, 1), DefaultYaw)
-    Protected FollowPitchRotation As New AxisAngleRotation3D(New Vector3D(0, 1, 0), DefaultPicth)
+    Protected FollowPitchRotation As New AxisAngleRotation3D(New Vector3D(0, 1, 0), DefaultPitch)
     Protected FollowRollRotation As New AxisAngleRotation3D(New Vector3D(1, 0, 0), DefaultRoll)
     Public ReadOnly Property CombinedTransforms As Transform3DGroup
         Get

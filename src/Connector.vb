@@ -12,7 +12,7 @@ Public Class Connector
 
     Public Extension As Connector
     Public Support As Connector
-    Public Lenght As Double
+    Public Length As Double
 
     Public Shared ReadOnly AngleProperty As DependencyProperty
 
@@ -56,22 +56,22 @@ Public Class Connector
         RaiseEvent AngleChanged(Me, EventArgs.Empty)
     End Sub
 
-    Public Sub New(ByVal lenght As Double)
-        Me.Lenght = lenght
+    Public Sub New(ByVal length As Double)
+        Me.Length = length
     End Sub
 
     ''' <summary>
     ''' Links the chain both ways, so the support also points forward to this segment.
     ''' </summary>
-    Public Sub New(ByVal support As Connector, ByVal lenght As Double)
-        Me.New(lenght)
+    Public Sub New(ByVal support As Connector, ByVal length As Double)
+        Me.New(length)
         Me.Support = support
         support.Extension = Me
     End Sub
 
     Protected Overrides Function CreateInstanceCore() As Freezable
         ' The clone keeps its support but is not made the support's extension.
-        Return New Connector(Lenght) With {.Support = Support}
+        Return New Connector(Length) With {.Support = Support}
     End Function
 
     ''' <summary>

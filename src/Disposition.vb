@@ -144,7 +144,7 @@ Public MustInherit Class Disposition
     ''' <summary>
     ''' Needs a perspective presentation.
     ''' </summary>
-    Public Overridable ReadOnly Property DefaulBehavior() As CameraBehavior
+    Public Overridable ReadOnly Property DefaultBehavior() As CameraBehavior
         Get
             Return PerspectivePresentation.RotateBehavior
         End Get
@@ -228,15 +228,15 @@ Public MustInherit Class Disposition
         Tables.Clear()
     End Sub
 
-    Public Overridable Function GetFolowableBalls(ByVal side As PlaySide) As IEnumerable(Of Ball)
-        Return GetFolowableBalls(Of Ball)(side)
+    Public Overridable Function GetFollowableBalls(ByVal side As PlaySide) As IEnumerable(Of Ball)
+        Return GetFollowableBalls(Of Ball)(side)
     End Function
 
-    Public Overridable Function GetFolowableBalls(Of T As Ball)(ByVal side As PlaySide) As IEnumerable(Of T)
-        Return GetFolowableBalls(Of T)(Game.Balls, side)
+    Public Overridable Function GetFollowableBalls(Of T As Ball)(ByVal side As PlaySide) As IEnumerable(Of T)
+        Return GetFollowableBalls(Of T)(Game.Balls, side)
     End Function
 
-    Protected Function GetFolowableBalls(Of T As Ball)(ByVal balls As IEnumerable(Of Ball), ByVal side As PlaySide) As IEnumerable(Of T)
+    Protected Function GetFollowableBalls(Of T As Ball)(ByVal balls As IEnumerable(Of Ball), ByVal side As PlaySide) As IEnumerable(Of T)
         Return From ball In balls.OfType(Of T)()
                Where side = ball.Side
     End Function

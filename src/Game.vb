@@ -102,14 +102,14 @@ Public Class Game
     Private Sub AddBall(ByVal sender As Object, ByVal e As ItemEventArgs(Of Ball)) Handles Balls.ItemAdded
         ' Every ball added to the list is watched for loss. The handler is detached in RemoveBall,
         ' so a ball leaving the list is no longer watched.
-        AddHandler e.Item.Lost, AddressOf Me.LooseBall
+        AddHandler e.Item.Lost, AddressOf Me.LoseBall
     End Sub
 
     Private Sub RemoveBall(ByVal sender As Object, ByVal e As ItemEventArgs(Of Ball)) Handles Balls.ItemRemoved
-        RemoveHandler e.Item.Lost, AddressOf Me.LooseBall
+        RemoveHandler e.Item.Lost, AddressOf Me.LoseBall
     End Sub
 
-    Private Sub LooseBall(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub LoseBall(ByVal sender As Object, ByVal e As EventArgs)
         ' Removal goes through Balls so the ItemRemoved handler detaches this handler.
         Me.Balls.Remove(CType(sender, Ball))
     End Sub

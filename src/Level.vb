@@ -58,7 +58,7 @@ Public Class Level : Inherits ComposedShape
     End Sub
     Public Sub ConnectEmplacements()
         For Each side As Pentagon In Sides
-            side.ConnectToFallowing()
+            side.ConnectToFollowing()
             side.ConnectToOpposite()
             side.ConnectTables(IsFlipped)
         Next

@@ -87,7 +87,7 @@ Public Class NavigateBehavior
     End Function
 
     Private Sub SetInitialChangeBallAction()
-        Dim availableBalls = Disposition.GetFolowableBalls(PlaySide.Above)
+        Dim availableBalls = Disposition.GetFollowableBalls(PlaySide.Above)
         Dim followBall As PolyhedronBall
         If availableBalls.Any Then
             followBall = DirectCast(availableBalls.Random, PolyhedronBall)

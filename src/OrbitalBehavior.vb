@@ -84,7 +84,7 @@ Public MustInherit Class OrbitalBehavior
     Private Sub SetOrbit(sender As Object, e As EventArgs) Handles MyBase.Selected
         ' On selection, a random Above-side ball is chosen. If there is none, the orbit is left as
         ' it is.
-        Dim ball = Me.Disposition.GetFolowableBalls(PlaySide.Above).Random
+        Dim ball = Me.Disposition.GetFollowableBalls(PlaySide.Above).Random
 
         If Not ball Is Nothing Then
 

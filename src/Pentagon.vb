@@ -35,7 +35,7 @@ Public Class Pentagon
     Return Players(edge).Location.GetMiddle(Players(edge + 1).Location)
   End Function
 
-  Public Sub ConnectToFallowing()
+  Public Sub ConnectToFollowing()
     Dim Neighbour = CType(Neighbours(4), Pentagon)
     ' Table 4 is shared with neighbour 4's table 1. Players 4 and 5 take that neighbour's players
     ' 2 and 1, in reverse order.

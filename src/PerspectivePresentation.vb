@@ -156,7 +156,7 @@ Partial Public NotInheritable Class PerspectivePresentation
   End Function
 
   ''' <summary>
-  ''' The default behavior depends on the new disposition's DefaulBehavior, so it is recomputed and
+  ''' The default behavior depends on the new disposition's DefaultBehavior, so it is recomputed and
   ''' reselected, then the view is zoomed to the new content.
   ''' </summary>
   Private Sub SelectDefaultBehavior(sender As Object, e As EventArgs) _
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class PerspectivePresentation
       ' Base default is used when there is no disposition, or when its preferred behavior is not
       ' currently a preset.
       If Disposition Is Nothing Then Return MyBase.GetDefault(choice)
-      Dim PreferredBehavior = Disposition.DefaulBehavior
+      Dim PreferredBehavior = Disposition.DefaultBehavior
       If Not choice.Presets.Contains(PreferredBehavior) Then Return MyBase.GetDefault(choice)
       Return PreferredBehavior
     ElseIf choice Is Dispositions Then

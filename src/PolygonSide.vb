@@ -80,7 +80,7 @@ Public Class PolygonSide : Inherits Followable
     ''' <remarks>Return all balls of the specified <see cref="PlaySide"/> so the <see cref="Ball.Polyhedron"/> can be access from the <see cref="RootParent"/></remarks>
     Public Overrides Function GetFollowablesAfterZoom(disposition As RecursiveDisposition, side As PlaySide) As IEnumerable(Of Followable)
         ' After a zoom, only balls on the requested side can be followed.
-        Return disposition.GetFolowableBalls(side)
+        Return disposition.GetFollowableBalls(side)
     End Function
 
 End Class

@@ -50,15 +50,15 @@ Public Class Posture
         Body.Translate(BodyOffset, duration)
         ' The hand's direction is fixed by the wrist angle. Subtracting it leaves the upper arm
         ' and forearm only the wrist to reach.
-        Dim wristOffset = WristAngle.ToVector(Arm.Hand.Lenght)
+        Dim wristOffset = WristAngle.ToVector(Arm.Hand.Length)
         Dim locationOffset = ArmOffset - wristOffset
         Dim locationDistance# = Math.Sqrt(Math.Pow(locationOffset.X, 2) + Math.Pow(locationOffset.Y, 2))
         ' Law of cosines gives the elbow angle. With lengths 3 and 4 and a distance of 5, it is
         ' 90°. The distance must lie between |a−b| and a+b, or Acos returns NaN.
-        Dim sss = GetAngleSSS(Arm.UpperArm.Lenght, Arm.ForeArm.Lenght, locationDistance)
+        Dim sss = GetAngleSSS(Arm.UpperArm.Length, Arm.ForeArm.Length, locationDistance)
         ' Law of sines gives the shoulder angle opposite the forearm. Asin limits it to at most
         ' 90°.
-        Dim ssa = GetAngleSSA(Arm.ForeArm.Lenght, locationDistance, sss)
+        Dim ssa = GetAngleSSA(Arm.ForeArm.Length, locationDistance, sss)
         Dim upperArmAngle = Arm.UpperArm.Angle
         ' Keeps the new angle within π of the current one, so the rotation animates the short way
         ' round.

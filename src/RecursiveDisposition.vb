@@ -107,7 +107,7 @@ Public Class RecursiveDisposition
         End Get
     End Property
 
-    Public Overrides ReadOnly Property DefaulBehavior As CameraBehavior
+    Public Overrides ReadOnly Property DefaultBehavior As CameraBehavior
         Get
             Return NavigateBehavior
         End Get
@@ -463,16 +463,16 @@ Public Class RecursiveDisposition
         Return Leaf.GetAllPolygons(side)
     End Function
 
-    Public Overrides Function GetFolowableBalls(side As PlaySide) As IEnumerable(Of Ball)
-        Return GetFolowableBalls(Of PolyhedronBall)(side)
+    Public Overrides Function GetFollowableBalls(side As PlaySide) As IEnumerable(Of Ball)
+        Return GetFollowableBalls(Of PolyhedronBall)(side)
     End Function
 
-    Public Overrides Function GetFolowableBalls(Of T As Ball)(side As PlaySide) As IEnumerable(Of T)
-        Return GetFolowableBalls(Of T)(Leaf.ChildBalls, side)
+    Public Overrides Function GetFollowableBalls(Of T As Ball)(side As PlaySide) As IEnumerable(Of T)
+        Return GetFollowableBalls(Of T)(Leaf.ChildBalls, side)
     End Function
 
     Public Function GetAllFollowables(side As PlaySide) As IEnumerable(Of Followable)
-        Dim balls As IEnumerable(Of Followable) = GetFolowableBalls(side)
+        Dim balls As IEnumerable(Of Followable) = GetFollowableBalls(side)
         Dim polygons As IEnumerable(Of Followable) = GetAllPolygons(side)
         ' Balls come before polygons in the result.
         Return balls.Concat(polygons)

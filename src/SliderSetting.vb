@@ -58,9 +58,9 @@ Public Class SliderSetting
         Me.DefaultValue = initialValue
         Me.Value = initialValue
     End Sub
-    Public Sub New(name As String, minimumValue As Double, maximumValue As Double, initialValue As Double, tickFreqency As Double)
+    Public Sub New(name As String, minimumValue As Double, maximumValue As Double, initialValue As Double, tickFrequency As Double)
         Me.New(name, minimumValue, maximumValue, initialValue)
-        Me.TickFrequency = tickFreqency
+        Me.TickFrequency = tickFrequency
     End Sub
 
     Protected Overrides Function CreateSelector() As Control

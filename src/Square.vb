@@ -32,7 +32,7 @@ Public Class Square
     ''' pentagon's table 1, and player slots 4 and 5 take the pentagon's players 2 and 1 in reversed
     ''' order.
     ''' </summary>
-    Public Sub ConnectToFallowing()
+    Public Sub ConnectToFollowing()
         Dim pentagon = DirectCast(Neighbours(4), Pentagon)
         Tables(4) = pentagon.Tables(1)
         For offset = 0 To 1

@@ -188,7 +188,7 @@ Public Class Trajectory
         End Get
     End Property
 
-    Public ReadOnly Property VericalSpeed As Double
+    Public ReadOnly Property HorizontalSpeed As Double
         Get
             Return Table.Project(Impulsion).To2D.Length
         End Get
