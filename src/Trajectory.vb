@@ -287,10 +287,9 @@ Public Class Trajectory
 
         Dim blockDistance = table.GetNetDistance(target - origin, origin)
         Dim horizontalDistance = table.Project(target - origin).To2D.Length
-        Dim k = table.Gravity(ball.Side).Scalar
+        Dim a = table.Gravity(ball.Side).Scalar
 
         Dim minHit As Double = Trajectory.MinimumDuration.TotalSeconds
-        Dim a = k
         Dim a0 = originHeight, d = blockDistance,
             v = horizontalDistance, h = targetHeight
 
@@ -367,10 +366,9 @@ Public Class Trajectory
         Dim horizontalDistance As Double = horizontalRatio.Length()
         Dim ratioAtNet = blockDistance / horizontalDistance
 
-        Dim k = table.Gravity(ball.Side).Scalar
+        Dim a = table.Gravity(ball.Side).Scalar
 
         'Use known height and duration to find impulsion
-        Dim a = k
         Dim a0 = originHeight, ha = targetHeight,
             t = duration.TotalSeconds()
         Dim verticalSpeed As Double = -ball.Side * (a * t ^ 2 - ha + a0) / t
